@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="DietaryBilling.aspx.vb" Inherits="Dietary_DietaryBilling" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="DietaryBilling.aspx.vb" Inherits="Dietary_DietaryBilling" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
