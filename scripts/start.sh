@@ -18,17 +18,17 @@ cp node_modules/jquery-ui/themes/cupertino/jquery-ui.css src/jqueryui/css/cupert
 cp -r node_modules/jquery-ui/themes/cupertino/images src/jqueryui/css/cupertino/
 dotnet build src/App.vbproj -nologo -v q
 
+for p in "$run"/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
+sleep 1
 pg_ctlcluster 15 main start 2>/dev/null || pg_ctlcluster 15 main status >/dev/null
 pg() { runuser -u postgres -- psql -v ON_ERROR_STOP=1 -qtA "$@"; }
-[ "${FRESH:-0}" = 1 ] && pg -c "DROP DATABASE IF EXISTS cas"
+[ "${FRESH:-0}" = 1 ] && pg -c "DROP DATABASE IF EXISTS cas WITH (FORCE)"
 [ -n "$(pg -c "SELECT 1 FROM pg_roles WHERE rolname = 'cas'")" ] || pg -c "CREATE ROLE cas LOGIN PASSWORD 'cas'"
 if [ -z "$(pg -c "SELECT 1 FROM pg_database WHERE datname = 'cas'")" ]; then
     pg -c "CREATE DATABASE cas OWNER cas"
     PGPASSWORD=cas psql -v ON_ERROR_STOP=1 -q -h localhost -U cas -d cas -f src/App_Data/schema.sql -f src/App_Data/sample.sql
 fi
 
-for p in "$run"/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
-sleep 1
 PATH=$root/stubs:$PATH MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$fcgi \
     > "$run/fastcgi.log" 2>&1 < /dev/null &
 echo $! > "$run/fastcgi.pid"

@@ -73,7 +73,7 @@ Namespace Cylaza.Sysatro.CAS.Core
         ''' <summary>A client's code by its name, "" when unknown.</summary>
         Public Function GetCustomer(ByVal clientName As String) As String
             Dim dt As DataTable = DBHelper.GetTable("SELECT cu_code FROM customer WHERE cuc_name = @p0", clientName)
-            Return IIf(dt.Rows.Count > 0, dt.Rows(0)(0).ToString, "")
+            Return If(dt.Rows.Count > 0, dt.Rows(0)(0).ToString, "")
         End Function
 
         ''' <summary>True while the bill may be cancelled: its cash is not collected.</summary>
