@@ -47,6 +47,14 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub ItemsFoundByPartOfTheirName()
+        Dim page As New Site()
+        Dim items As Object() = page.Method("loadItemList", New With {.Item = "ff"})
+        Assert.Equal({"F002:COFFEE"}, items.Select(Function(i) i("FiCode") & ":" & i("FiName")))
+        Assert.Empty(page.Method("loadItemList", New With {.Item = "pizza"}))
+    End Sub
+
+    <Fact>
     Public Sub BillIsAddedSavedFoundLoadedAndCancelled()
         Dim page As New Site()
         Dim billNo = page.Method("GetBillno")

@@ -33,6 +33,11 @@ Namespace Cylaza.Sysatro.CAS.Core
                                      "FROM fooditem WHERE fi_code = @p0", fiCode, If(ipNo, ""))
         End Function
 
+        ''' <summary>The food items whose name holds the text.</summary>
+        Public Function LoadItems(ByVal itemName As String) As DataTable
+            Return DBHelper.GetTable("SELECT fi_code, fic_name FROM fooditem WHERE strpos(upper(fic_name), upper(@p0)) > 0 ORDER BY fic_name", If(itemName, ""))
+        End Function
+
         ''' <summary>The items of a diet marking for one course and consumption type, at the inpatient rate; condition is added SQL, empty for none.</summary>
         Public Function GetItemListMarking(ByVal dmSlno As String, ByVal csCode As String, ByVal consumeType As String, ByVal condition As String) As DataTable
             Return DBHelper.GetTable("SELECT row_number() OVER (ORDER BY d.fi_code) AS slno, f.fic_name AS item, d.fi_code AS itemcode, d.dmn_qty AS units, " &

@@ -8,6 +8,7 @@
     <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css" rel="stylesheet" />
     <script type="text/javascript" src="../jqueryui/js/jquery-1.9.0.js"></script>
     <script type="text/javascript" src="../jqueryui/js/jquery-ui-1.10.0.custom.js"></script>
+    <script type="text/javascript" src="DietaryBilling.js"></script>
     <link href="../css/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
     <link href="../CSS/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
     <script type="text/javascript">
@@ -321,6 +322,9 @@
                                 style="width: 97%;" />
                         </td>
                     </tr>
+                    <tr>
+                        <td colspan="4" style="vertical-align: top;"><div id="divStaffList"></div></td>
+                    </tr>
                 </table>
                 <div>
                     <input type="button" id="btnSOk" runat="server" class="NewButton" value="Ok" style="width: 9%;" />
@@ -363,6 +367,9 @@
                              <input type="button" id="btnBsearch" runat="server" class="NewButton" value="Search"
                                 style="width: 50%;" />
                         </td>
+                    </tr>
+                    <tr>
+                        <td colspan="6" style="vertical-align: top;"><div id="divBillList"></div></td>
                     </tr>
                 </table>
                 <div>

@@ -28,6 +28,10 @@ Partial Class Dietary_DietaryBilling
         Public CuCode As String
         Public ScCode As String
     End Class
+    Public Class FoodItem
+        Public FiCode As String
+        Public FiName As String
+    End Class
     <WebMethod()> _
     Public Shared Function loadPatdetails(ByVal paramData As Dictionary(Of String, String)) As Patient
         Dim objtran As New DietBookCancelBLL
@@ -309,6 +313,21 @@ Partial Class Dietary_DietaryBilling
         End If
         Return Rate
     End Function
+    <WebMethod()> _
+    Public Shared Function loadItemList(ByVal paramData As Dictionary(Of String, String)) As List(Of FoodItem)
+        Dim objtran As New DietaryBillingBLL
+        Dim Items As New List(Of FoodItem)
+        Try
+            For Each dr As DataRow In objtran.LoadItems(paramData.Item("Item")).Rows
+                Items.Add(New FoodItem With {.FiCode = dr("fi_code"), .FiName = dr("fic_name")})
+            Next
+        Catch ex As Exception
+            Dim _genFun As New GenFunction
+            _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
+                                    ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+        End Try
+        Return Items
+    End Function
     Private Sub FillRepeater(Optional ByVal ReqNo As String = "")
         Try
 
@@ -500,7 +519,7 @@ Partial Class Dietary_DietaryBilling
                                 DirectCast(.FindControl("hidFootItemSlno"), HtmlInputHidden).Value = DirectCast(RptBillDetl.Items(i).FindControl("hidItemSlno"), HtmlInputHidden).Value
                                 Dim RowItem As HtmlTableRow = DirectCast(e.Item.FindControl("rwSeleceted"), HtmlTableRow)
                             End With
-                            RunScript("$('#RptBillDetl_TxtItem').focus();", False)
+                            RunScript("$('[id^=RptBillDetl][id$=_TxtItem]').focus();", False)
                         End If
                     Next
                 Case "DeleteRow" 'delete row from grid 
@@ -929,15 +948,15 @@ Partial Class Dietary_DietaryBilling
         Dim row As DataRow
 
         Try
-            RunScript("$('#RptBillDetl_txtRate,#RptBillDetl_txtDiscAmount,#RptBillDetl_txtDiscPercentage').attr('disabled', 'disabled');", True)
+            RunScript("$('[id^=RptBillDetl][id$=_txtRate],[id^=RptBillDetl][id$=_txtDiscAmount],[id^=RptBillDetl][id$=_txtDiscPercentage]').attr('disabled', 'disabled');", True)
             Menu = BAL.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "DT", "S", "")
             If Menu.Rows.Count > 0 Then
                 For Each row In Menu.Select()
                     If IIf(IsDBNull(row("CMENU_UNIQUEID")), "", row("CMENU_UNIQUEID")) = "DTRATEEDIT" Then
-                        RunScript("$('#RptBillDetl_txtRate').removeAttr('disabled');", True)
+                        RunScript("$('[id^=RptBillDetl][id$=_txtRate]').removeAttr('disabled');", True)
                     Else
                         If IIf(IsDBNull(row("CMENU_UNIQUEID")), "", row("CMENU_UNIQUEID")) = "DTDISEDIT" Then
-                            RunScript("$('#RptBillDetl_txtDiscAmount,#RptBillDetl_txtDiscPercentage').removeAttr('disabled');", True)
+                            RunScript("$('[id^=RptBillDetl][id$=_txtDiscAmount],[id^=RptBillDetl][id$=_txtDiscPercentage]').removeAttr('disabled');", True)
                         End If
                     End If
                 Next
