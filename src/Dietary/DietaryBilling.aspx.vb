@@ -638,6 +638,7 @@ Partial Class Dietary_DietaryBilling
             RunScript("$('#btnbillsearch').hide();", True)
         End If
         If IsPostBack = False Then
+            LoadParamCanteen()
             FillRepeater()
             txtdate.Value = DateTime.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
             Dim PtNo, Cccode, Dmslno, IPNo, Cscode, DBill, DbDate, DBtype, ptname As String
@@ -812,7 +813,7 @@ Partial Class Dietary_DietaryBilling
                     objBEmark.RC_CODE = Wardcode
                     objBEmark.BD_CODE = BdCode
                     objBEmark.DMC_SUPTIME = SuptimeCode
-                    objBEmark.CS_CODE = SuptimeCode
+                    objBEmark.CS_CODE = Cscode
                     objBEmark.DMC_CONSUMETYPE = Cconsty
                     _genFun.ConvertToDate(Dbilldate, objBEmark.DMD_DATE, "dd/MM/yyyy")
                     objBEmark.DT_CODE = DietType
