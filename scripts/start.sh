@@ -16,6 +16,8 @@ cp node_modules/jquery/jquery.js src/jqueryui/js/jquery-1.9.0.js
 tail -n +2 node_modules/jquery-ui/jquery-ui.js > src/jqueryui/js/jquery-ui-1.10.0.custom.js
 cp node_modules/jquery-ui/themes/cupertino/jquery-ui.css src/jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css
 cp -r node_modules/jquery-ui/themes/cupertino/images src/jqueryui/css/cupertino/
+mkdir -p src/CSS
+cp node_modules/jquery-datetimepicker/jquery.datetimepicker.css src/CSS/
 dotnet build src/App.vbproj -nologo -v q
 
 for p in "$run"/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
