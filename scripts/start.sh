@@ -20,7 +20,7 @@ mkdir -p src/CSS
 cp node_modules/jquery-datetimepicker/jquery.datetimepicker.css src/CSS/
 dotnet build src/App.vbproj -nologo -v q
 
-for p in "$run"/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
+for p in "$run"/*.pid; do [ -f "$p" ] && { kill "$(cat "$p")" 2>/dev/null || true; }; rm -f "$p"; done
 sleep 1
 pg_ctlcluster 15 main start 2>/dev/null || pg_ctlcluster 15 main status >/dev/null
 pg() { runuser -u postgres -- psql -v ON_ERROR_STOP=1 -qtA "$@"; }
