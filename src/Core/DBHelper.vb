@@ -10,9 +10,9 @@ Namespace Cylaza.Sysatro.CAS.Core
             Return con
         End Function
 
-        ''' <summary>The WHERE part for a condition that the page built, none when it is empty.</summary>
-        Public Shared Function Where(ByVal condition As String) As String
-            Return IIf(String.IsNullOrWhiteSpace(condition), "", " WHERE " & condition)
+        ''' <summary>The WHERE (or, after another condition, AND) part for a condition that the caller gave, none when it is empty.</summary>
+        Public Shared Function Where(ByVal condition As String, Optional ByVal keyword As String = "WHERE") As String
+            Return IIf(String.IsNullOrWhiteSpace(condition), "", " " & keyword & " " & condition)
         End Function
 
         Public Shared Function GetTable(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable

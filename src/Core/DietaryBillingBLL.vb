@@ -44,7 +44,7 @@ Namespace Cylaza.Sysatro.CAS.Core
                                      "COALESCE(f.fin_iprate, f.fin_rate) AS rate, row_number() OVER (ORDER BY d.fi_code) AS itemslno " &
                                      "FROM dietmark m JOIN dietmarkdetl d ON d.dm_slno = m.dm_slno JOIN fooditem f ON f.fi_code = d.fi_code " &
                                      "WHERE m.dm_slno = @p0 AND m.cs_code = @p1 AND m.dmc_consumetype = @p2" &
-                                     IIf(String.IsNullOrWhiteSpace(condition), "", " AND " & condition) & " ORDER BY d.fi_code", dmSlno, csCode, consumeType)
+                                     DBHelper.Where(condition, "AND") & " ORDER BY d.fi_code", dmSlno, csCode, consumeType)
         End Function
 
         ''' <summary>The items of a saved bill.</summary>

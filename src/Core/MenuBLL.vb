@@ -5,7 +5,7 @@ Namespace Cylaza.Sysatro.CAS.Core
                                         ByVal moduleCode As String, ByVal menuType As String, ByVal condition As String) As DataTable
             Return DBHelper.GetTable("SELECT m.cmenu_uniqueid FROM usermenu m JOIN users u ON u.us_code = m.us_code " &
                                      "WHERE m.ho_code = @p0 AND m.us_code = @p1 AND u.usc_name = @p2 AND m.cmenu_module = @p3 AND m.cmenu_type = @p4" &
-                                     IIf(String.IsNullOrWhiteSpace(condition), "", " AND " & condition), hoCode, userCode, userName, moduleCode, menuType)
+                                     DBHelper.Where(condition, "AND"), hoCode, userCode, userName, moduleCode, menuType)
         End Function
     End Class
 End Namespace
