@@ -18,6 +18,8 @@ Public Class MarkingAndRightsTests
         Assert.Equal("44.00", page.Form("hidnetamt"))
         Assert.Contains("LoadpatDt('P0001')", page.Html)
         Assert.Contains("disabled", SaveButton(page.Html))
+        Assert.Contains("<select name=""cmbtype"" disabled=""disabled""", page.Html)
+        Assert.Contains("<select name=""cmbPaymentType"" disabled=""disabled""", page.Html)
     End Sub
 
     ''' <summary>Opens the link, edits a row (which opens Save), fills the header as LoadpatDt does and saves.</summary>
@@ -42,6 +44,7 @@ Public Class MarkingAndRightsTests
         Assert.Contains("Data Saved successfully", SaveFromLink(link))
         Assert.Equal("C2/LN/DT2/RAVI KUMAR", Site.Sql("SELECT cs_code || '/' || dmc_suptime || '/' || dt_code || '/' || pt_name FROM dietmarkbill WHERE dm_slno = @p0", dmSlno))
         Assert.Equal(bills + 1, Site.Sql("SELECT count(*) FROM canbillmast"))
+        Assert.Equal("GI/P0001", Site.Sql("SELECT cmc_type || cmc_cacr || '/' || pt_no FROM canbillmast ORDER BY cmc_slno DESC LIMIT 1"))
         Assert.Contains("Diet Already Billed", SaveFromLink(link))
         Assert.Equal(bills + 1, Site.Sql("SELECT count(*) FROM canbillmast"))
     End Sub

@@ -13,7 +13,7 @@ Public Class Site
     Public Shared ReadOnly Db As String = If(Environment.GetEnvironmentVariable("CAS_DB"), "Host=localhost;Database=cas;Username=cas;Password=cas")
     Private ReadOnly client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer})
     Private url As String
-    ''' <summary>The posted fields of the last page, as a browser would send them back.</summary>
+    ''' <summary>The posted fields of the last page, as a browser would send them back (a disabled list is not sent).</summary>
     Public Form As New Dictionary(Of String, String)
     Public Html As String
 
@@ -30,7 +30,7 @@ Public Class Site
             Dim name = Attr(m.Value, "name"), type = Attr(m.Value, "type")
             If name <> "" AndAlso type <> "image" AndAlso type <> "button" AndAlso type <> "submit" AndAlso type <> "checkbox" Then Form(name) = Attr(m.Value, "value")
         Next
-        For Each m As Match In Regex.Matches(page, "<select name=""([^""]+)""[\s\S]*?</select>")
+        For Each m As Match In Regex.Matches(page, "<select name=""([^""]+)""(?! disabled=)[\s\S]*?</select>")
             Dim sel = Regex.Match(m.Value, "<option selected=""selected"" value=""([^""]*)""")
             Form(m.Groups(1).Value) = If(sel.Success, sel.Groups(1).Value, Regex.Match(m.Value, "<option value=""([^""]*)""").Groups(1).Value)
         Next
