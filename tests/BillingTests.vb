@@ -59,7 +59,7 @@ Public Class BillingTests
         Dim page As New Site()
         Dim billNo = page.Method("GetBillno")
         page.Form("txtBill") = billNo
-        page.Form("txtPtno") = "P0002" : page.Form("txtpname") = "ANITA NAIR" : page.Form("hidIpno") = "IP0002"
+        page.Form("txtPtno") = "P0002" : page.Form("txtpname") = "ANITA & NAIR" : page.Form("hidIpno") = "IP0002"
         page.AddItem("TEA", "F001", "2", "8.00")
         page.AddItem("COFFEE", "F002", "1", "10.00")
         Assert.Equal(2, Rows(page.Html))
@@ -71,7 +71,7 @@ Public Class BillingTests
         Assert.Equal(0, Rows(page.Html))
 
         Dim list As String = page.Method("loadBillList", New With {.Bdate = Date.Today.ToString("dd/MM/yyyy"), .Bno = billNo, .ptno = "p0002", .Pname = "anita", .Bamt = "10.00", .Ptype = "I"})
-        Assert.Contains("<td>ANITA NAIR</td><td>10.00</td><td>ADMIN</td><td><input type='checkbox' id='chkcancel' disabled />", list)
+        Assert.Contains("<td>ANITA &amp; NAIR</td><td>10.00</td><td>ADMIN</td><td><input type='checkbox' id='chkcancel' disabled />", list)
         Dim slno = Regex.Match(list, "id='hidcmcslno' runat='server' value='(\d+)'").Groups(1).Value
         page.Form("hdnbillslno") = slno
         Assert.Contains("setbutton()", page.Click("btload"))

@@ -58,6 +58,13 @@ Public Class MarkingAndRightsTests
         Assert.Equal("N", page.Form("hidRateEdit"))
         Try
             Site.Sql("DELETE FROM usermenu WHERE cmenu_uniqueid = 'DTRATEEDIT'")
+            page = New Site()
+            page.Form("txtBill") = page.Method("GetBillno")
+            page.Form("txtPtno") = "P0001" : page.Form("txtpname") = "RAVI KUMAR" : page.Form("hidIpno") = "IP0001"
+            page.Form(page.Footer("txtDiscPercentage")) = "50.00" : page.Form(page.Footer("txtDiscAmount")) = "0.50"
+            page.AddItem("TEA", "F001", "1", "1.00")
+            Assert.Contains("Data Saved successfully", page.Click("btSave"))
+            Assert.Equal("8.00/0.00/8.00", Site.Sql("SELECT cdn_rate || '/' || cdn_disamt || '/' || cmn_netamt FROM canbillmast JOIN canbilldetl USING (cmc_slno) ORDER BY cmc_slno DESC LIMIT 1"))
             Site.Sql("UPDATE canparam SET cnn_editrate = 'Y'")
             page = New Site()
             Assert.DoesNotContain(Unlock, page.Html)

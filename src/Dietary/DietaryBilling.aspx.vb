@@ -15,6 +15,7 @@ Partial Class Dietary_DietaryBilling
     Implements IRequiresSessionState
     Private _genFun As New GenFunction
     Dim decimalCount As Decimal
+    Dim RateEdit, DiscEdit As Boolean
     Public Class Patient
         Public Ptno As String
         Public Ptname As String
@@ -65,7 +66,7 @@ Partial Class Dietary_DietaryBilling
         Try
             strPtNo = opPat.PatientNumberConvert(paramData.Item("type"))
             dt = objtran.LoadPatDetails(strPtNo)
-            OPparent.Ptno = strPtNo
+            If dt.Rows.Count > 0 Then OPparent.Ptno = strPtNo
 
             Return OPparent
         Catch ex As Exception
@@ -225,7 +226,7 @@ Partial Class Dietary_DietaryBilling
 
                     strBody += "<tr  class='RwData'><td id='thsl' class='tblRwIndx'>" & rowCount & "</td>"
                     strBody += "<td>" & dr("CMDDATE") & "</td>"
-                    strBody += "<td>" & dr("CM_NO") & "</td>"
+                    strBody += "<td>" & HttpUtility.HtmlEncode(dr("CM_NO")) & "</td>"
                     If dr("CMC_TYPE").ToString.Trim = "G" Then
                         strPatType = "General"
                     ElseIf dr("CMC_TYPE").ToString.Trim = "S" Then
@@ -240,13 +241,14 @@ Partial Class Dietary_DietaryBilling
                         strPayType = "Credit"
                     ElseIf dr("CMC_CACR").ToString.Trim = "M" Then
                         strPayType = "Complimentary"
+                    Else : strPayType = ""
                     End If
                     strBody += "<td>" & strPayType & "</td>"
                     strBody += "<td>" & strPatType & "</td>"
-                    strBody += "<td>" & dr("PT_NO") & "</td>"
-                    strBody += "<td>" & dr("CMC_NAME") & "</td>"
+                    strBody += "<td>" & HttpUtility.HtmlEncode(dr("PT_NO")) & "</td>"
+                    strBody += "<td>" & HttpUtility.HtmlEncode(dr("CMC_NAME")) & "</td>"
                     strBody += "<td>" & dr("CMN_NETAMT") & "</td>"
-                    strBody += "<td>" & dr("USC_NAME") & "</td>"
+                    strBody += "<td>" & HttpUtility.HtmlEncode(dr("USC_NAME")) & "</td>"
                     If dr("CMC_CANCEL").ToString() = "C" Then
                         strBody += "<td><input type='checkbox' id='chkcancel' checked='checked' disabled/></td>"
                     Else
@@ -756,6 +758,23 @@ Partial Class Dietary_DietaryBilling
                     Exit Sub
                 End If
             End If
+            'a rate or discount that the user may not edit is the item's own, and the row's net follows it
+            LoadParamCanteen()
+            If (Not RateEdit And hidRateEdit.Value <> "Y") Or Not DiscEdit Then
+                For Each Row As RepeaterItem In RptBillDetl.Items
+                    If Not RateEdit And hidRateEdit.Value <> "Y" Then
+                        DirectCast(Row.FindControl("hidrte"), HtmlInputHidden).Value = LoadItemRate(New Dictionary(Of String, String) From {{"FiCode", DirectCast(Row.FindControl("hiditemcodeM"), HtmlInputHidden).Value},
+                            {"Type", cmbtype.SelectedValue}, {"Sccode", hidScCode.Value}, {"IPno", hidIpno.Value}})
+                    End If
+                    If Not DiscEdit Then
+                        DirectCast(Row.FindControl("hiddiscprc"), HtmlInputHidden).Value = FormatNumber(0, decimalCount)
+                        DirectCast(Row.FindControl("hiddiscamt"), HtmlInputHidden).Value = FormatNumber(0, decimalCount)
+                    End If
+                    DirectCast(Row.FindControl("hidNtAmt"), HtmlInputHidden).Value = FormatNumber(CDec(DirectCast(Row.FindControl("hidUnt"), HtmlInputHidden).Value) * CDec(DirectCast(Row.FindControl("hidrte"), HtmlInputHidden).Value) -
+                        CDec(DirectCast(Row.FindControl("hiddiscamt"), HtmlInputHidden).Value), decimalCount)
+                Next
+                GetAmount()
+            End If
             With objBE
                 .CMC_CACR = cmbPaymentType.SelectedValue
                 .CU_CODE = hidCustomer.Value
@@ -840,12 +859,14 @@ Partial Class Dietary_DietaryBilling
                 End If
             Else
                 RunScript("ShowError1('Error','Failed to save');")
+                Exit Sub
             End If
             ClrscrSave()
             RunScript("Setwindow();", True)
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
                                     ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
+            RunScript("ShowError1('Error','Failed to save');")
         End Try
     End Sub
     Protected Sub btSave_Click(sender As Object, e As EventArgs) Handles btSave.Click
@@ -955,9 +976,11 @@ Partial Class Dietary_DietaryBilling
                 For Each row In Menu.Select()
                     If IIf(IsDBNull(row("CMENU_UNIQUEID")), "", row("CMENU_UNIQUEID")) = "DTRATEEDIT" Then
                         RunScript("$('[id^=RptBillDetl][id$=_txtRate]').removeAttr('disabled');", True)
+                        RateEdit = True
                     Else
                         If IIf(IsDBNull(row("CMENU_UNIQUEID")), "", row("CMENU_UNIQUEID")) = "DTDISEDIT" Then
                             RunScript("$('[id^=RptBillDetl][id$=_txtDiscAmount],[id^=RptBillDetl][id$=_txtDiscPercentage]').removeAttr('disabled');", True)
+                            DiscEdit = True
                         End If
                     End If
                 Next
