@@ -760,9 +760,10 @@ Partial Class Dietary_DietaryBilling
             End If
             'a rate or discount that the user may not edit is the item's own, and the row's net follows it
             LoadParamCanteen()
-            If (Not RateEdit And hidRateEdit.Value <> "Y") Or Not DiscEdit Then
+            Dim RateLocked As Boolean = Not RateEdit And hidRateEdit.Value <> "Y"
+            If RateLocked Or Not DiscEdit Then
                 For Each Row As RepeaterItem In RptBillDetl.Items
-                    If Not RateEdit And hidRateEdit.Value <> "Y" Then
+                    If RateLocked Then
                         DirectCast(Row.FindControl("hidrte"), HtmlInputHidden).Value = LoadItemRate(New Dictionary(Of String, String) From {{"FiCode", DirectCast(Row.FindControl("hiditemcodeM"), HtmlInputHidden).Value},
                             {"Type", cmbtype.SelectedValue}, {"Sccode", hidScCode.Value}, {"IPno", hidIpno.Value}})
                     End If
