@@ -86,7 +86,7 @@ Partial Class Dietary_DietaryBilling
         Dim StrCondition As String = ""
 
         Try
-            StaffNo = paramData.Item("type").ToString.PadLeft(5, "0")
+            StaffNo = paramData.Item("type").PadLeft(5, "0")
             StrCondition = "em_code='" & StaffNo.Replace("'", "''") & "' "
             dt = objtran.LoadStaff(StrCondition)
             OPparent.Stno = StaffNo
@@ -107,10 +107,8 @@ Partial Class Dietary_DietaryBilling
     End Function
     <WebMethod()> _
     Public Shared Function GetBillno() As String
-        Dim Billno As String
         Dim objtran As New DietaryBillingBLL
-        Billno = objtran.GetBillno()
-        Return Billno
+        Return objtran.GetBillno()
     End Function
     <WebMethod()> _
     Public Shared Function loadStaffList(ByVal paramData As Dictionary(Of String, String)) As String
@@ -179,7 +177,6 @@ Partial Class Dietary_DietaryBilling
     Public Shared Function loadBillList(ByVal paramData As Dictionary(Of String, String)) As String
         Dim objtran As New DietaryBillingBLL
         Dim dt As New DataTable
-        Dim opParent As New Patient
         Dim opPat As PatientBLL = New PatientBLL
         Dim strTableData As String
         Dim rowCount As Integer
@@ -188,8 +185,6 @@ Partial Class Dietary_DietaryBilling
         Dim strPatType As String = ""
         Dim strPatCode As String = ""
         Dim strPayType As String = ""
-        Dim strCancel As String = ""
-        Dim _genFun As New GenFunction
         Try
 
             If paramData.Item("Bdate") <> "" Then
@@ -268,8 +263,8 @@ Partial Class Dietary_DietaryBilling
             strTableData = strBody
 
         Catch ex As Exception
-            Dim logFun As New GenFunction
-            logFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
+            Dim _genFun As New GenFunction
+            _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
                                     ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
             strTableData = ""
         End Try
@@ -277,7 +272,6 @@ Partial Class Dietary_DietaryBilling
     End Function
     <WebMethod()> _
     Public Shared Function ClrscrStaffSearch() As String
-        Dim strTableData As String
         Dim strBody As String = ""
         strBody = "<table id='tblDietDtl' class='CommonTable dataTable' width='100%' border='0' cellspacing='0' cellpadding='4'>"
         strBody += "<thead><tr><th style='width: 5%;'>Sl#</th><th style='width: 10%;'>Emp ID</th><th style='width: 20%;'>Alias</th><th style='width: 25%;'>Name</th><th style='width: 20%;'>Category</th>"
@@ -286,12 +280,10 @@ Partial Class Dietary_DietaryBilling
         strBody += "<th style='display:none;'>HiidenFields</th></tr></thead>"
 
         strBody += "</table>"
-        strTableData = strBody
-        Return strTableData
+        Return strBody
     End Function
     <WebMethod()> _
     Public Shared Function ClrscrBillSearch() As String
-        Dim strTableData As String
         Dim strBody As String = ""
         strBody = "<table id='tblDietDtl' class='CommonTable dataTable' width='100%' border='0' cellspacing='0' cellpadding='4'>"
         strBody += "<thead><tr><th style='width: 5%;'>Sl#</th><th style='width: 10%;'>Date</th><th style='width: 10%;'>Bill#</th><th style='width: 10%;'>Type</th><th style='width: 10%;'>Category</th>"
@@ -299,14 +291,12 @@ Partial Class Dietary_DietaryBilling
         strBody += "<th style='display:none;'>HiidenFields</th></tr></thead>"
 
         strBody += "</table>"
-        strTableData = strBody
-        Return strTableData
+        Return strBody
     End Function
     <WebMethod()> _
     Public Shared Function LoadItemRate(ByVal paramData As Dictionary(Of String, String)) As String
         Dim objtran As New DietaryBillingBLL
         Dim dt As New DataTable
-        Dim Body As String = ""
         Dim Rate As String
         Rate = "0.00"
         dt = objtran.GetItemRate(paramData.Item("FiCode"), paramData.Item("Type"), paramData.Item("Sccode"), paramData.Item("IPno"))
@@ -357,8 +347,6 @@ Partial Class Dietary_DietaryBilling
         Dim slno As Integer = 0
         Dim itmslno As Integer = 0
         Dim i As Integer
-        Dim FltStatus As String
-        Dim itmcode As String
         Try
             dtNew.Columns.Add("Slno")
             dtNew.Columns.Add("Item")
@@ -441,7 +429,6 @@ Partial Class Dietary_DietaryBilling
                     Next
                     With RptBillDetl.Controls(RptBillDetl.Controls.Count - 1).Controls(0)
                         If dtNew.Select("ItemSlno='" & DirectCast(.FindControl("hidFootItemSlno"), HtmlInputHidden).Value & "'").Count <> 0 Then
-                            FltStatus = ""
                             rwNew = dtNew.Select("ItemSlno='" & DirectCast(.FindControl("hidFootItemSlno"), HtmlInputHidden).Value & "'").FirstOrDefault
                             rwNew("Edited") = 1
                         Else
@@ -519,7 +506,6 @@ Partial Class Dietary_DietaryBilling
                                 End If
                                 DirectCast(.FindControl("txtNetAmount"), HtmlInputText).Value = FormatNumber(DirectCast(RptBillDetl.Items(i).FindControl("hidNtAmt"), HtmlInputHidden).Value, decimalCount)
                                 DirectCast(.FindControl("hidFootItemSlno"), HtmlInputHidden).Value = DirectCast(RptBillDetl.Items(i).FindControl("hidItemSlno"), HtmlInputHidden).Value
-                                Dim RowItem As HtmlTableRow = DirectCast(e.Item.FindControl("rwSeleceted"), HtmlTableRow)
                             End With
                             RunScript("$('[id^=RptBillDetl][id$=_TxtItem]').focus();", False)
                         End If
@@ -529,8 +515,6 @@ Partial Class Dietary_DietaryBilling
                         btSave.Enabled = True
                     End If
                     Dim rptControl As Repeater = RptBillDetl
-                    Dim itm As String
-                    Dim Saved As String
                     dtNew.Clear()
                     For i = 0 To RptBillDetl.Items.Count - 1
                         If e.CommandArgument <> DirectCast(rptControl.Items(i).FindControl("hidItemSlno"), HtmlInputHidden).Value Or DirectCast(rptControl.Items(i).FindControl("hidSavd"), HtmlInputHidden).Value = 1 Then
@@ -548,8 +532,6 @@ Partial Class Dietary_DietaryBilling
                             rwNew("NetAmt") = DirectCast(rptControl.Items(i).FindControl("hidNtAmt"), HtmlInputHidden).Value
                             rwNew("Saved") = DirectCast(rptControl.Items(i).FindControl("hidSavd"), HtmlInputHidden).Value
                             rwNew("Edited") = DirectCast(rptControl.Items(i).FindControl("hidEditd"), HtmlInputHidden).Value
-                            itmcode = DirectCast(rptControl.Items(i).FindControl("hidItemSlno"), HtmlInputHidden).Value
-                            Saved = DirectCast(rptControl.Items(i).FindControl("hidSavd"), HtmlInputHidden).Value
                             If e.CommandArgument = DirectCast(rptControl.Items(i).FindControl("hidItemSlno"), HtmlInputHidden).Value And DirectCast(rptControl.Items(i).FindControl("hidSavd"), HtmlInputHidden).Value = 1 Then
                                 rwNew("Removed") = 1
                             Else
@@ -643,10 +625,9 @@ Partial Class Dietary_DietaryBilling
             LoadParamCanteen()
             FillRepeater()
             txtdate.Value = DateTime.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-            Dim PtNo, Cccode, Dmslno, IPNo, Cscode, DBill, DbDate, DBtype, ptname As String
+            Dim PtNo, Dmslno, Cscode, DBtype As String
             PtNo = Request.QueryString("pt_no") 'to get patient no from short link
             Dmslno = Request.QueryString("DMSlNo")
-            IPNo = Request.QueryString("IpNo")
             Cscode = Request.QueryString("CsCode")
             DBtype = Request.QueryString("DBCType")
             If PtNo <> "" Then
@@ -731,12 +712,6 @@ Partial Class Dietary_DietaryBilling
         Dim objslBAL As New DietMarkBLL
         Dim DbdetlList As List(Of DietaryBillingDetlDto)
         Dim DbdetlBE As DietaryBillingDetlDto
-        Dim ItmIndx As Integer
-        Dim ItmCode As String
-        Dim Qty As String
-        Dim rate As String
-        Dim DisPer As String
-        Dim DispAmt As String
         Dim Ptno As String
         Dim DMSlno As String
         Dim IpNo As String
@@ -797,11 +772,9 @@ Partial Class Dietary_DietaryBilling
 
             End With
 
-            ItmIndx = 0
             DbdetlList = New List(Of DietaryBillingDetlDto)
             With RptBillDetl
                 For i = 0 To RptBillDetl.Items.Count - 1
-                    ItmIndx = ItmIndx + 1
                     DbdetlBE = New DietaryBillingDetlDto
                     DbdetlBE.FI_CODE = DirectCast(.Items(i).FindControl("hiditemcodeM"), HtmlInputHidden).Value
                     DbdetlBE.CDN_QTY = DirectCast(.Items(i).FindControl("hidUnt"), HtmlInputHidden).Value
@@ -843,8 +816,7 @@ Partial Class Dietary_DietaryBilling
                     objBEmark.OU_CODE = Session("Outletcode")
                     objBEmark.MultiHospitalCode = HttpContext.Current.Session("hoCode")
                     objBElist.Add(objBEmark)
-                    Dim flgcheckd As Boolean = New Boolean()
-                    flgcheckd = objslBAL.SaveDietMarkListFromBill(objBElist)
+                    Dim flgcheckd As Boolean = objslBAL.SaveDietMarkListFromBill(objBElist)
                     If flgcheckd = True Then
                         ClrscrSave()
                         RunScript("Setwindow();", True)
@@ -917,8 +889,6 @@ Partial Class Dietary_DietaryBilling
     Function CheckPtno() As Boolean
         Dim objtran As New DietBookCancelBLL
         Dim dt As DataTable
-        Dim strPtNo As String = ""
-        Dim opPat As PatientBLL = New PatientBLL
         Try
 
             dt = objtran.LoadPatDetails(txtPtno.Value)
@@ -928,7 +898,6 @@ Partial Class Dietary_DietaryBilling
                 Return False
             End If
         Catch ex As Exception
-            Dim _genFun As New GenFunction
             _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
                                     ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
             Return False
@@ -940,15 +909,13 @@ Partial Class Dietary_DietaryBilling
         Dim objtran As New DietaryBillingBLL
         Dim dt As New DataTable
         Dim StaffNo As String = ""
-        Dim OPparent As New Staff
         Dim StrCondition As String = ""
 
 
         Try
-            StaffNo = txtPtno.Value.ToString.PadLeft(5, "0")
+            StaffNo = txtPtno.Value.PadLeft(5, "0")
             StrCondition = "em_code='" & StaffNo.Replace("'", "''") & "' "
             dt = objtran.LoadStaff(StrCondition)
-            OPparent.Stno = StaffNo
             If dt.Rows.Count > 0 Then
                 Return True
             Else
@@ -957,7 +924,6 @@ Partial Class Dietary_DietaryBilling
 
 
         Catch ex As Exception
-            Dim _genFun As New GenFunction
             _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " &
                                     ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
             Return False
@@ -967,7 +933,6 @@ Partial Class Dietary_DietaryBilling
     Private Function LoadSpecificRights() As Boolean
         Dim BAL As MenuBLL = New MenuBLL
         Dim Menu As DataTable = New DataTable
-        Dim i As Integer
         Dim row As DataRow
 
         Try
