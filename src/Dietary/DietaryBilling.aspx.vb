@@ -641,50 +641,50 @@ Partial Class Dietary_DietaryBilling
                 Dim objtran As New DietaryBillingBLL
                 Dim dt As New DataTable
                 If Cscode <> "" AndAlso DBtype <> "" Then
-                    Dim clsvarADD As DataColumn
-                    Dim clsvarNEtADD As DataColumn
-                    Dim clsvarCanel As DataColumn
-                    Dim clsvarEdit As DataColumn
+                    Dim clsvarDisc As DataColumn
+                    Dim clsvarNetAmt As DataColumn
+                    Dim clsvarRemoved As DataColumn
+                    Dim clsvarSaved As DataColumn
                     dt = objtran.GetItemListMarking(Dmslno, Cscode, DBtype, "")
 
-                    clsvarNEtADD = New DataColumn
-                    With clsvarNEtADD
+                    clsvarNetAmt = New DataColumn
+                    With clsvarNetAmt
                         .DataType = Type.GetType("System.Decimal")
                         .ColumnName = "NetAmt"
                         .Expression = "Rate * Units"
                     End With
-                    dt.Columns.Add(clsvarNEtADD)
+                    dt.Columns.Add(clsvarNetAmt)
 
-                    clsvarADD = New DataColumn
-                    With clsvarADD
+                    clsvarDisc = New DataColumn
+                    With clsvarDisc
                         .DataType = Type.GetType("System.Decimal")
                         .ColumnName = "Disc%"
                         .DefaultValue = "0.00"
                     End With
-                    dt.Columns.Add(clsvarADD)
+                    dt.Columns.Add(clsvarDisc)
 
-                    clsvarADD = New DataColumn
-                    With clsvarADD
+                    clsvarDisc = New DataColumn
+                    With clsvarDisc
                         .DataType = Type.GetType("System.Decimal")
                         .ColumnName = "DiscAmt"
                         .DefaultValue = "0.00"
                     End With
-                    dt.Columns.Add(clsvarADD)
+                    dt.Columns.Add(clsvarDisc)
 
 
-                    clsvarCanel = New DataColumn
-                    With clsvarCanel
+                    clsvarRemoved = New DataColumn
+                    With clsvarRemoved
                         .ColumnName = "Removed"
                         .DefaultValue = "0"
                     End With
-                    dt.Columns.Add(clsvarCanel)
+                    dt.Columns.Add(clsvarRemoved)
 
-                    clsvarEdit = New DataColumn
-                    With clsvarEdit
+                    clsvarSaved = New DataColumn
+                    With clsvarSaved
                         .ColumnName = "Saved"
                         .DefaultValue = "0"
                     End With
-                    dt.Columns.Add(clsvarEdit)
+                    dt.Columns.Add(clsvarSaved)
 
                     dt.Columns.Add("Edited")
 
@@ -1006,52 +1006,52 @@ Partial Class Dietary_DietaryBilling
     Protected Sub btload_ServerClick(sender As Object, e As EventArgs) Handles btload.ServerClick
         Dim objbill As New DietaryBillingBLL
         Dim dt As New DataTable
-        Dim clsvarADD As DataColumn
-        Dim clsvarNEtADD As DataColumn
-        Dim clsvarCanel As DataColumn
-        Dim clsvarEdit As DataColumn
+        Dim clsvarDisc As DataColumn
+        Dim clsvarNetAmt As DataColumn
+        Dim clsvarRemoved As DataColumn
+        Dim clsvarSaved As DataColumn
         dt = objbill.LoadBillCancel(hdnbillslno.Value)
 
-        clsvarNEtADD = New DataColumn
-        With clsvarNEtADD
+        clsvarNetAmt = New DataColumn
+        With clsvarNetAmt
             .DataType = Type.GetType("System.Decimal")
             .ColumnName = "NetAmt"
             .Expression = "Rate * Units"
         End With
-        dt.Columns.Add(clsvarNEtADD)
+        dt.Columns.Add(clsvarNetAmt)
 
 
-        clsvarADD = New DataColumn
-        With clsvarADD
+        clsvarDisc = New DataColumn
+        With clsvarDisc
             .DataType = Type.GetType("System.Decimal")
             .ColumnName = "Disc%"
             .DefaultValue = "0.00"
         End With
-        dt.Columns.Add(clsvarADD)
+        dt.Columns.Add(clsvarDisc)
 
 
-        clsvarADD = New DataColumn
-        With clsvarADD
+        clsvarDisc = New DataColumn
+        With clsvarDisc
             .DataType = Type.GetType("System.Decimal")
             .ColumnName = "DiscAmt"
             .DefaultValue = "0.00"
         End With
-        dt.Columns.Add(clsvarADD)
+        dt.Columns.Add(clsvarDisc)
 
 
-        clsvarCanel = New DataColumn
-        With clsvarCanel
+        clsvarRemoved = New DataColumn
+        With clsvarRemoved
             .ColumnName = "Removed"
             .DefaultValue = "0"
         End With
-        dt.Columns.Add(clsvarCanel)
+        dt.Columns.Add(clsvarRemoved)
 
-        clsvarEdit = New DataColumn
-        With clsvarEdit
+        clsvarSaved = New DataColumn
+        With clsvarSaved
             .ColumnName = "Saved"
             .DefaultValue = "0"
         End With
-        dt.Columns.Add(clsvarEdit)
+        dt.Columns.Add(clsvarSaved)
 
 
         dt.Columns.Add("Edited")
