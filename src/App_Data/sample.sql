@@ -1,4 +1,4 @@
--- Sample data: enough to try every job of the Dietary Billing screen.
+-- Sample data: enough to try everything the Dietary Billing screen does.
 INSERT INTO patient VALUES ('P0001', 'RAVI KUMAR'), ('P0002', 'ANITA NAIR'), ('P0003', 'JOHN MATHEW');
 INSERT INTO admission (ip_no, pt_no, ipd_disdate) VALUES ('IP0001', 'P0001', NULL), ('IP0002', 'P0002', NULL),
     ('IP0003', 'P0003', now() - interval '2 days');

@@ -217,8 +217,7 @@
                         <FooterTemplate>
                             <tr id="Tr2">
                                 <td style="width: 2%;">
-                                    <input type="text" id="TxtItem" runat="server" class="input_allocate4
-                 ndatory" style="width: 98%;" />
+                                    <input type="text" id="TxtItem" runat="server" class="input_allocate4 Mandatory" style="width: 98%;" />
                                     <input type="hidden" id="TxtFootItem" runat="server" value="" />
                                     <input type="hidden" id="hidItem" runat="server" />
                                     <input type="hidden" id="hidItemCode" runat="server" />
